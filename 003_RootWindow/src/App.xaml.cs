@@ -1,0 +1,6 @@
+using System.Windows;
+
+namespace RootWindow {
+    public partial class App : Application {
+    }
+}
