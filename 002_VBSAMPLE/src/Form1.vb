@@ -192,12 +192,13 @@ Public Class Form1
     Private Function SockRecv(ByRef sock As System.Net.Sockets.Socket, ByRef recvstr As String) As Boolean
         ' An upper bound of 1024 gives 1025 bytes.
         Dim rcvdata(1024) As Byte
+        Dim rcvcount As Integer
 
         ' The caller's previous reply is discarded because recvstr is passed ByRef.
         recvstr = ""
 
-        ' Clearing matters because GetString below decodes the whole buffer, not just the bytes
-        ' received; unused bytes become NUL characters.
+        ' GetString below decodes only the bytes received (Receive returns their count), so the
+        ' rest of the buffer never reaches recvstr.
         Do
             '受信バッファのクリア
             System.Array.Clear(rcvdata, 0, rcvdata.Length)
@@ -205,14 +206,14 @@ Public Class Form1
             '応答を受信
             Try
                 ' A receive timeout or any other socket error ends the read with False.
-                sock.Receive(rcvdata)
+                rcvcount = sock.Receive(rcvdata)
             Catch exc As SocketException
                 MsgBox("Timeout - Socket.Receive()", MsgBoxStyle.OkOnly, "error")
                 Return False
             End Try
 
             '受信バッファからの文字列の読み込み
-            recvstr = recvstr + System.Text.Encoding.GetEncoding("US-ASCII").GetString(rcvdata)
+            recvstr = recvstr + System.Text.Encoding.GetEncoding("US-ASCII").GetString(rcvdata, 0, rcvcount)
 
             ' The reply is complete only when ">" has arrived, since one reply may span several
             ' receives; every ">" is removed afterwards.

@@ -62,9 +62,7 @@ Partial Public Class VBWindow
     Private Sub btnWrite_Click(sender As Object, e As RoutedEventArgs)
         If (Not (CType(btnConnect.Content, String) = "Close")) Then Exit Sub
         If (_tcs IsNot Nothing) Then
-            ' The value is appended with no separator, so entering "12" sends "write12" plus a
-            ' line feed.
-            _tcs.Send("write" & tbWrite.Text & vbLf)
+            _tcs.Send("write " & tbWrite.Text & vbLf)
         End If
     End Sub
 

@@ -46,9 +46,9 @@ namespace TurtleLib
 
             int commandEnd = _receiveBuffer.FindIndex(b=>b=='>');
 
-            // A '>' still at the front means the reply is not complete yet; the bytes stay
-            // buffered for the next SocketReceived.
-            if (commandEnd == 0) return;
+            // No '>' yet means the reply is not complete; the bytes stay buffered for the next
+            // SocketReceived.
+            if (commandEnd == -1) return;
             string response = System.Text.Encoding.ASCII.GetString(_receiveBuffer.ToArray()).TrimEnd('>', '\n', '\r');
 
             if (ResponseArrived != null) ResponseArrived(_lastCommandString,response);
