@@ -45,7 +45,15 @@ Public Class Form1
         End Try
 
         'ポート番号の設定（TextBoxに書き込まれた文字を読み込んで設定を行う）
-        portNumber = CInt(PORTPC.Text)
+        ' A port that is not a number, or too large for an Integer, takes -1 so that the check
+        ' below shows the error.
+        Try
+            portNumber = CInt(PORTPC.Text)
+        Catch ice As System.InvalidCastException
+            portNumber = -1
+        Catch oe As System.OverflowException
+            portNumber = -1
+        End Try
         If portNumber < 0 Or portNumber > 65535 Then
             MsgBox("PortNumberString is not a valid port number.", MsgBoxStyle.OkOnly, "error")
             Return
@@ -211,6 +219,11 @@ Public Class Form1
                 MsgBox("Timeout - Socket.Receive()", MsgBoxStyle.OkOnly, "error")
                 Return False
             End Try
+
+            ' Zero bytes means the unit closed the connection: no ">" can come any more.
+            If rcvcount = 0 Then
+                Return False
+            End If
 
             '受信バッファからの文字列の読み込み
             recvstr = recvstr + System.Text.Encoding.GetEncoding("US-ASCII").GetString(rcvdata, 0, rcvcount)

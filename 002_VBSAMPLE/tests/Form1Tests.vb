@@ -1,3 +1,7 @@
+Imports System.Net
+Imports System.Net.Sockets
+Imports System.Text
+Imports System.Threading
 Imports System.Windows.Forms
 Imports LanUnit
 Imports Xunit
@@ -14,17 +18,27 @@ Public Class Form1Tests
     Private Shared Function RunTest(ByVal productCode As String) As String
         Dim unit As New LanUnitServer(0, productCode)
         unit.Start()
+        Try
+            Return ClickTest(unit.Port.ToString())
+        Finally
+            unit.Stop()
+        End Try
+    End Function
+
+    ''' <summary>
+    ''' Opens Form1, types 127.0.0.1, the port and "0x5A", clicks Test and returns the label.
+    ''' </summary>
+    Private Shared Function ClickTest(ByVal port As String) As String
         Dim form As New Form1()
         Try
             form.Show()
             form.Controls("IPPC").Text = "127.0.0.1"
-            form.Controls("PORTPC").Text = unit.Port.ToString()
+            form.Controls("PORTPC").Text = port
             form.Controls("WVAL").Text = "0x5A"
             CType(form.Controls("BTNPC"), Button).PerformClick()
             Return form.Controls("Label").Text
         Finally
             form.Close()
-            unit.Stop()
         End Try
     End Function
 
@@ -41,6 +55,46 @@ Public Class Form1Tests
     <InlineData("0004", "Unknown device" & vbCrLf)>
     Public Sub TestTakesTheBranchOfTheProductCode(ByVal productCode As String, ByVal shown As String)
         Assert.Equal(shown, RunTest(productCode))
+    End Sub
+
+    <Fact>
+    Public Sub TestShowsAnErrorForAPortThatIsNotANumber()
+        Dim caption As String = Nothing
+        Dim closer As New System.Windows.Forms.Timer() With {.Interval = 100}
+        AddHandler closer.Tick, Sub()
+                                    For Each box As Form In Application.OpenForms
+                                        If TypeOf box IsNot Form1 Then
+                                            caption = box.Text
+                                            box.Close()
+                                            Exit For
+                                        End If
+                                    Next
+                                End Sub
+        closer.Start()
+        ClickTest("port")
+        closer.Dispose()
+        Assert.Equal("error", caption)
+    End Sub
+
+    <Fact>
+    Public Sub TestEndsWhenTheUnitClosesBeforeItsPrompt()
+        Dim listener As New TcpListener(IPAddress.Loopback, 0)
+        listener.Start()
+        Dim unit As New Thread(Sub()
+                                   Using socket As Socket = listener.AcceptSocket()
+                                       socket.Send(Encoding.ASCII.GetBytes(">"))
+                                       socket.Receive(New Byte(15) {})
+                                   End Using
+                               End Sub)
+        unit.Start()
+        Dim shown As String = Nothing
+        Dim test As New Thread(Sub() shown = ClickTest(CType(listener.LocalEndpoint, IPEndPoint).Port.ToString()))
+        test.IsBackground = True
+        test.SetApartmentState(ApartmentState.STA)
+        test.Start()
+        Assert.True(test.Join(10000))
+        listener.Stop()
+        Assert.Equal("", shown)
     End Sub
 
 End Class
