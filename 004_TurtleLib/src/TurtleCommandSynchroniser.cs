@@ -42,7 +42,7 @@ namespace TurtleLib
 
             // A leading '>' is a prompt left over from before this command's reply, not its
             // terminator.
-            if (_receiveBuffer[0] == ('>')) _receiveBuffer.RemoveAt(0);
+            if (_receiveBuffer[0] == '>') _receiveBuffer.RemoveAt(0);
 
             int commandEnd = _receiveBuffer.FindIndex(b=>b=='>');
 
@@ -76,9 +76,7 @@ namespace TurtleLib
             SocketReceived += TokeniseReceivedStream;
             base.Send(ary);
             _timeoutTimer = new DispatcherTimer();
-            // TimeSpan ticks are 100 ns, so ms * 10000; the default 5000 ms gives 50,000,000
-            // ticks.
-            _timeoutTimer.Interval = new TimeSpan(Timeout * 10000);
+            _timeoutTimer.Interval = new TimeSpan(Timeout * TimeSpan.TicksPerMillisecond);
             _timeoutTimer.Tick += (obj, args) =>
             {
                 // If no reply arrives in time, the connection is closed instead of left waiting.

@@ -35,7 +35,7 @@ namespace TurtleLib
             Timeout = 5 * 1000;
             _receivedBuffer = new List<Byte>();
             _sendBuffer = new List<Byte>();
-            TaskScheduler _uiSyncContext = TaskScheduler.FromCurrentSynchronizationContext();
+            _uiSyncContext = TaskScheduler.FromCurrentSynchronizationContext();
         }
         ~TurtleSocket()
         {
@@ -101,7 +101,7 @@ namespace TurtleLib
                     RaiseSocketMessageEvent("接続は閉じました．");
                     if (SocketClosed != null) SocketClosed();
                 }
-            }, _uiSyncContext); ;
+            }, _uiSyncContext);
         }
 
         /// <summary>
