@@ -32,7 +32,7 @@ namespace CSSAMPLE
                 if (!int.TryParse(tbPort.Text, out port)) return;
 
                 _tcs = new TurtleCommandSynchroniser();
-                _tcs.SocketMessageRaised += tsock_SocketStateChanged;
+                _tcs.SocketMessageRaised += tsock_SocketMessageRaised;
                 _tcs.SocketConnected += tsock_SocketConnected;
                 _tcs.SocketClosed += tsock_SocketClosed;
                 _tcs.ResponseArrived += tsc_ResponseArrived;
@@ -110,7 +110,7 @@ namespace CSSAMPLE
             btnConnect.Content = "Connect";
         }
 
-        private void tsock_SocketStateChanged(string message)
+        private void tsock_SocketMessageRaised(string message)
         {
             SocketMessage_Add(message);
         }

@@ -15,7 +15,7 @@ Partial Public Class VBWindow
             If (Not (Integer.TryParse(tbPort.Text, port))) Then Exit Sub
             _tcs = New TurtleCommandSynchroniser()
 
-            AddHandler _tcs.SocketMessageRaised, AddressOf tsock_SocketStateChanged
+            AddHandler _tcs.SocketMessageRaised, AddressOf tsock_SocketMessageRaised
             AddHandler _tcs.SocketConnected, AddressOf tsock_SocketConnected
             AddHandler _tcs.SocketClosed, AddressOf tsock_SocketClosed
             AddHandler _tcs.ResponseArrived, AddressOf tsc_ResponseArrived
@@ -81,7 +81,7 @@ Partial Public Class VBWindow
     Private Sub tsock_SocketClosed()
         btnConnect.Content = "Connect"
     End Sub
-    Private Sub tsock_SocketStateChanged(ByVal message As String)
+    Private Sub tsock_SocketMessageRaised(ByVal message As String)
         ' Newest message goes on top.
         tbSocketMessage.Text = message & Environment.NewLine & tbSocketMessage.Text
     End Sub

@@ -27,7 +27,7 @@ namespace VCSAMPLE {
 				// A fresh synchroniser is built per connection, so handlers are attached once per
 				// instance rather than accumulating.
 				_tcs = new TurtleCommandSynchroniser();
-				_tcs.SocketMessageRaised += tsock_SocketStateChanged;
+				_tcs.SocketMessageRaised += tsock_SocketMessageRaised;
 				_tcs.SocketConnected += tsock_SocketConnected;
 				_tcs.SocketClosed += tsock_SocketClosed;
 				_tcs.ResponseArrived += tsc_ResponseArrived;
@@ -103,7 +103,7 @@ namespace VCSAMPLE {
 
 
 
-		void tsock_SocketStateChanged(string message) {
+		void tsock_SocketMessageRaised(string message) {
 			SocketMessage_Add(message);
 		}
 		#endregion
