@@ -123,8 +123,8 @@ namespace CSSAMPLE
 
 
         /// <summary>
-        /// The reply is routed by the prefix of the command that caused it. Each command ends in
-        /// "\n", which is why StartsWith is used rather than an exact match.
+        /// The reply is routed by the prefix of the command that caused it. The write command
+        /// carries its value, which is why StartsWith is used rather than an exact match.
         /// </summary>
         private void tsc_ResponseArrived(string cmd, string res)
         {

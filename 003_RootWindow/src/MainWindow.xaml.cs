@@ -19,12 +19,10 @@ namespace RootWindow {
                 new VCForm().Show();
             }
             else if (sender == this.btnShowVBWindow) {
-                var w = new VBWindow();
-                w.Show();
+                new VBWindow().Show();
             }
             else if (sender == this.btnShowCSWindow) {
-                var w = new CSWindow();
-                w.Show();
+                new CSWindow().Show();
             }
         }
     }
