@@ -1,6 +1,5 @@
 // Stand-in for the LAN I/O unit, a device that can't be had here: it listens on 127.0.0.1 and
 // answers pcode, info, read and write the way the programs expect, every reply ended by "\r\n>".
-using System;
 using System.Net;
 using System.Net.Sockets;
 using System.Text;
